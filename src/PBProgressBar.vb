@@ -65,6 +65,7 @@ Public Class PBProgressBar
                 xOffset += 2
             End If
         End If
+        Invalidate()
     End Sub
 
     ''' <summary>
