@@ -199,7 +199,7 @@ Public Class PBProgressBarTests
         pb.TextAnzeige = True : pb.Text = "MMMM" : pb.Farbverlauf = True
         pb.FarbverlaufRichtung = direction : pb.ProzentFontClr = Color.Red : pb.ProzentFontClr2 = Color.Lime
         Dim bmp = Render(pb)
-        Dim text = Pixels(bmp, Color.Black).Count
+        Dim blank = Pixels(bmp, Color.Black).Count
         Dim best = Function(sign As Integer)
                        Dim pt As Point, most As Integer = Integer.MinValue
                        For x = 0 To bmp.Width - 1
@@ -210,7 +210,7 @@ Public Class PBProgressBarTests
                        Next
                        Return If(horizontal, pt.X, pt.Y)
                    End Function
-        Assert.True(text < bmp.Width * bmp.Height, "no text painted")
+        Assert.True(blank < bmp.Width * bmp.Height, "no text painted")
         Assert.Equal(redFirst, best(1) < best(-1))
     End Sub
 
