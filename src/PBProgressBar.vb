@@ -26,6 +26,7 @@ Public Class PBProgressBar
         Else
             If xOffset >= Height + _MB Then xOffset = -_MB Else xOffset += 2
         End If
+        Invalidate()
     End Sub
 
     ''' <summary>
@@ -38,7 +39,7 @@ Public Class PBProgressBar
             Dim thewidth As Integer = ClientRectangle.Width
             Dim marqueerange As Integer = (Me.Maximum - Me.Minimum)
             Dim y As Integer = ClientRectangle.Height
-            Dim x As Integer = (thewidth / marqueerange) * Value
+            Dim x As Integer = (thewidth / marqueerange) * (Value - Minimum)
             If xOffset >= x + _MB Then
                 ' Once the highlight has passed the fill end, its width is restored from
                 ' MarqueeBreite and it restarts fully outside the near edge.
@@ -55,7 +56,7 @@ Public Class PBProgressBar
             Dim theheight As Integer = ClientRectangle.Height
             Dim thewidth As Integer = ClientRectangle.Width
             Dim marqueerange As Integer = (Me.Maximum - Me.Minimum)
-            Dim x As Integer = (theheight / marqueerange) * Value
+            Dim x As Integer = (theheight / marqueerange) * (Value - Minimum)
             Dim y As Integer = ClientRectangle.Width
             If xOffset >= x + _MB Then
                 _MB = MarqueeBreite : xOffset = -_MB
@@ -85,8 +86,8 @@ Public Class PBProgressBar
         Dim relativwert As Integer = (Maximum - Minimum)
         Dim y As Integer = Me.ClientRectangle.Height
         ' VB "/" divides as Double and the result is rounded into the Integer. Example: width 200,
-        ' range 100, Value 40 gives 2.0 * 40 = 80 pixels.
-        Dim x As Integer = (Hoehe / relativwert) * Value
+        ' range 100, Value 40 above Minimum gives 2.0 * 40 = 80 pixels.
+        Dim x As Integer = (Hoehe / relativwert) * (Value - Minimum)
         Dim HFarbeOben As Color = _HFO
         Dim HFarbeUnten As Color = _HFU
         Dim FarbeOben As Color = _BFO
@@ -97,8 +98,8 @@ Public Class PBProgressBar
         Dim Balken As New LinearGradientBrush(New Point(0, 0), New Point(0, y), FarbeOben, FarbeUnten)
         Dim Glas As New LinearGradientBrush(New Point(0, 0), New Point(0, y), GlaeserOben, GlaeserUnten)
 
-        ' Example: Value 30, Maximum 120 gives 25. Value 1, Maximum 3 gives 33.33, stored as 33.
-        Dim PRZ As Integer = (Value / Maximum) * 100
+        ' Example: Value 30 in 0..120 gives 25. Value 1 in 0..3 gives 33.33, stored as 33.
+        Dim PRZ As Integer = ((Value - Minimum) / relativwert) * 100
 
         If Me.Style() = ProgressBarStyle.Blocks Then
             If _HT = True Then
@@ -120,7 +121,7 @@ Public Class PBProgressBar
             Else
                 ' Vertical fill scales by the client height. The gradients run horizontally here,
                 ' so the shading runs across the bar.
-                y = (Breite / relativwert) * Value
+                y = (Breite / relativwert) * (Value - Minimum)
                 x = (Me.ClientRectangle.Width)
                 Dim Hpkt As Point = New Point(0, 0)
                 Dim Hpkt2 As Point = New Point(Hoehe, 0)
@@ -156,7 +157,7 @@ Public Class PBProgressBar
                 e.Graphics.FillRectangle(Brum, New Rectangle(xOffset, 0, _MB, y))
                 e.Graphics.FillRectangle(Grum, New Rectangle(xOffset, 0, _MB, y / _TN))
             Else
-                y = (Breite / relativwert) * Value
+                y = (Breite / relativwert) * (Value - Minimum)
                 x = (Me.ClientRectangle.Width)
                 Dim Hpkt As Point = New Point(0, 0)
                 Dim Hpkt2 As Point = New Point(Hoehe, 0)
@@ -183,7 +184,7 @@ Public Class PBProgressBar
                 Dim Grum As New LinearGradientBrush(Bpt1, Bpt2, GlaeserOben, GlaeserUnten)
                 e.Graphics.FillRectangle(Grum, New Rectangle(xOffset, 0, _MB, y / _TN))
             Else
-                y = (Breite / relativwert) * Value
+                y = (Breite / relativwert) * (Value - Minimum)
                 x = (Me.ClientRectangle.Width)
                 Dim Hpkt As Point = New Point(0, 0)
                 Dim Hpkt2 As Point = New Point(Hoehe, 0)
@@ -562,6 +563,8 @@ Public Class PBProgressBar
                 timer1.Stop()
                 timer2.Start()
             Else
+                ' The marquee block takes the configured width, not that of a narrowed highlight.
+                _MB = _MB2
                 timer1.Start()
                 timer2.Stop()
             End If
@@ -610,10 +613,11 @@ Public Class PBProgressBar
 
     Private Function MeasureString(ByVal Text As String, ByVal FontName As String, ByVal FontSize As Single) As SizeF
         Dim fFont As New Font(FontName, FontSize)
-        ' A 1×1 bitmap only provides a Graphics for measuring. Both are disposed before returning.
+        ' A 1×1 bitmap only provides a Graphics for measuring. All three are disposed before returning.
         Dim bmp As New Bitmap(1, 1)
         Dim g As Graphics = Graphics.FromImage(bmp)
         Dim sizef As SizeF = g.MeasureString(Text, fFont)
+        fFont.Dispose()
         g.Dispose()
         bmp.Dispose()
         Return sizef
@@ -633,6 +637,11 @@ Public Class PBProgressBar
         timer2.Enabled = False
         timer2.Interval = MyBase.MarqueeAnimationSpeed
         AddHandler timer2.Tick, AddressOf Timer2_Tick
+    End Sub
+
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing Then timer1.Dispose() : timer2.Dispose()
+        MyBase.Dispose(disposing)
     End Sub
 
 

@@ -81,7 +81,8 @@ Public Class PBProgressBarTests
     <InlineData(False, False, 160, 40)>
     Sub BarGrowsFromTheChosenEdge(horizontal As Boolean, forward As Boolean, barAt As Integer, backgroundAt As Integer)
         Dim pb = NewBar(If(horizontal, 200, 30), If(horizontal, 30, 200), 40)
-        pb.Horizontal = horizontal : pb.LinksNachRechts = forward
+        ' Value 70 in the range 50..100 fills 40 %, as Value 40 in 0..100 does.
+        pb.Horizontal = horizontal : pb.LinksNachRechts = forward : pb.Minimum = 50 : pb.Value = 70
         Dim bmp = Render(pb)
         Dim px = Function(i As Integer) If(horizontal, Clr(bmp, i, 15), Clr(bmp, 15, i))
         Assert.Equal(Color.Blue.ToArgb(), px(barAt))
@@ -99,14 +100,18 @@ Public Class PBProgressBarTests
         Assert.Equal({Color.Blue.ToArgb(), Color.Blue.ToArgb()}, {Clr(bmp, 40, 0), Clr(bmp, 40, 29)})
     End Sub
 
-    ' MarqueeBreite 0 gives a block 50 wide.
+    ' MarqueeBreite 0 gives a block 50 wide, also after a Continuous highlight has narrowed.
     <Theory>
     <InlineData(True)>
     <InlineData(False)>
     Sub MarqueeBlockMovesAndWraps(horizontal As Boolean)
-        Dim pb = NewBar(If(horizontal, 200, 20), If(horizontal, 20, 200), 0)
-        pb.Horizontal = horizontal : pb.MarqueeBreite = 0 : pb.Style = ProgressBarStyle.Marquee
+        Dim pb = NewBar(If(horizontal, 200, 20), If(horizontal, 20, 200), 50)
+        pb.Horizontal = horizontal : pb.MarqueeBreite = 0 : pb.Style = ProgressBarStyle.Continuous
+        pb.GlassTransparenzOben = 255 : pb.GlassTransparenzUnten = 255
         Dim f = Show(pb)
+        Dim glass = Function() Run(Render(pb), Color.Lime, horizontal)
+        Assert.True(Pump(Function() glass().Count < 50 AndAlso glass().DefaultIfEmpty(0).First() > 0), "no narrowed highlight")
+        pb.GlassTransparenzOben = 0 : pb.GlassTransparenzUnten = 0 : pb.Style = ProgressBarStyle.Marquee
         Dim block = Function() Run(Render(pb), Color.Blue, horizontal)
         Assert.True(Pump(Function() block().Count = 50), "no block 50 wide")
         Assert.True(Pump(Function() block().DefaultIfEmpty(-1).First() > 120), "the block does not move along the bar")
@@ -136,7 +141,8 @@ Public Class PBProgressBarTests
     Sub ContinuousHighlightNarrowsIntoFillEndAndRestarts(horizontal As Boolean)
         Dim pb = NewBar(If(horizontal, 200, 20), If(horizontal, 20, 200), 50)
         pb.Horizontal = horizontal : pb.MarqueeBreite = 20 : pb.Style = ProgressBarStyle.Continuous
-        pb.GlassTransparenzOben = 255 : pb.GlassTransparenzUnten = 255
+        ' Value 75 in the range 50..100 ends the fill at 100, as Value 50 in 0..100 does.
+        pb.GlassTransparenzOben = 255 : pb.GlassTransparenzUnten = 255 : pb.Minimum = 50 : pb.Value = 75
         Dim f = Show(pb)
         Dim glass As List(Of Integer) = Nothing
         Dim frame = Function()
@@ -164,8 +170,9 @@ Public Class PBProgressBarTests
     <InlineData(47, True)>
     <InlineData(48, False)>
     Sub KomplementaerTakesBackgroundUpTo47PercentElseBar(value As Integer, onBackground As Boolean)
+        ' Value 50 + value in the range 50..150 is value %.
         Dim pb = NewBar(200, 30, value)
-        pb.Komplementaer = True
+        pb.Komplementaer = True : pb.Maximum = 150 : pb.Minimum = 50 : pb.Value = 50 + value
         Dim bmp = Render(pb)
         Assert.Equal(onBackground, Pixels(bmp, Color.Cyan).Count > 0)
         Assert.Equal(Not onBackground, Pixels(bmp, Color.Yellow).Count > 0)
