@@ -81,20 +81,20 @@ Public Class PBProgressBar
 
     Private Sub Grafik(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         e.Graphics.SmoothingMode = SmoothingMode.HighQuality
-        Dim Breite As Integer = Me.ClientRectangle.Height
-        Dim Hoehe As Integer = Me.ClientRectangle.Width
+        Dim Hoehe As Integer = Me.ClientRectangle.Height
+        Dim Breite As Integer = Me.ClientRectangle.Width
         Dim relativwert As Integer = (Maximum - Minimum)
         Dim y As Integer = Me.ClientRectangle.Height
         ' VB "/" divides as Double and the result is rounded into the Integer. Example: width 200,
         ' range 100, Value 40 above Minimum gives 2.0 * 40 = 80 pixels.
-        Dim x As Integer = (Hoehe / relativwert) * (Value - Minimum)
+        Dim x As Integer = (Breite / relativwert) * (Value - Minimum)
         Dim HFarbeOben As Color = _HFO
         Dim HFarbeUnten As Color = _HFU
         Dim FarbeOben As Color = _BFO
         Dim FarbeUnten As Color = _BFU
         Dim GlaeserOben As Color = Color.FromArgb(_TrO, _GF)
         Dim GlaeserUnten As Color = Color.FromArgb(_TrU, _GF)
-        Dim Hintergrund As New LinearGradientBrush(New Point(0, 0), New Point(0, Breite), HFarbeOben, HFarbeUnten)
+        Dim Hintergrund As New LinearGradientBrush(New Point(0, 0), New Point(0, Hoehe), HFarbeOben, HFarbeUnten)
         Dim Balken As New LinearGradientBrush(New Point(0, 0), New Point(0, y), FarbeOben, FarbeUnten)
         Dim Glas As New LinearGradientBrush(New Point(0, 0), New Point(0, y), GlaeserOben, GlaeserUnten)
 
@@ -105,26 +105,26 @@ Public Class PBProgressBar
             If _HT = True Then
                 If _FR = True Then
 
-                    e.Graphics.FillRectangle(Hintergrund, 0, 0, Hoehe, Breite)
+                    e.Graphics.FillRectangle(Hintergrund, 0, 0, Breite, Hoehe)
                     e.Graphics.FillRectangle(Balken, 0, 0, x, y)
                     ' _TN divides the glass height: 1 covers the full bar, 2 the top half.
                     ' Example: height 30 with Halb gives 15.
                     e.Graphics.FillRectangle(Glas, 0, 0, x, y \ _TN)
                 Else
 
-                    e.Graphics.FillRectangle(Hintergrund, 0, 0, Hoehe, Breite)
+                    e.Graphics.FillRectangle(Hintergrund, 0, 0, Breite, Hoehe)
                     ' With right-to-left fill the bar is anchored at the right edge and grows
                     ' leftwards.
-                    e.Graphics.FillRectangle(Balken, Hoehe - x, 0, x, y)
-                    e.Graphics.FillRectangle(Glas, Hoehe - x, 0, x, y \ _TN)
+                    e.Graphics.FillRectangle(Balken, Breite - x, 0, x, y)
+                    e.Graphics.FillRectangle(Glas, Breite - x, 0, x, y \ _TN)
                 End If
             Else
                 ' Vertical fill scales by the client height. The gradients run horizontally here,
                 ' so the shading runs across the bar.
-                y = (Breite / relativwert) * (Value - Minimum)
+                y = (Hoehe / relativwert) * (Value - Minimum)
                 x = (Me.ClientRectangle.Width)
                 Dim Hpkt As Point = New Point(0, 0)
-                Dim Hpkt2 As Point = New Point(Hoehe, 0)
+                Dim Hpkt2 As Point = New Point(Breite, 0)
                 Dim Bpkt As Point = New Point(0, 0)
                 Dim Bpkt2 As Point = New Point(x, 0)
                 Dim Gpkt As Point = New Point(0, 0)
@@ -135,21 +135,21 @@ Public Class PBProgressBar
                 Dim Glas2 As New LinearGradientBrush(Gpkt, Gpkt2, GlaeserOben, GlaeserUnten)
 
                 If _FR = True Then
-                    e.Graphics.FillRectangle(Hintergrund2, 0, 0, Hoehe, Breite)
+                    e.Graphics.FillRectangle(Hintergrund2, 0, 0, Breite, Hoehe)
                     e.Graphics.FillRectangle(Balken2, 0, 0, x, y)
                     e.Graphics.FillRectangle(Glas2, 0, 0, x \ _TN, y)
                 Else
-                    e.Graphics.FillRectangle(Hintergrund2, 0, 0, Hoehe, Breite)
+                    e.Graphics.FillRectangle(Hintergrund2, 0, 0, Breite, Hoehe)
                     ' Bottom-up fill: the bar starts at the bottom edge and grows upwards.
-                    e.Graphics.FillRectangle(Balken2, 0, Breite - y, x, y)
-                    e.Graphics.FillRectangle(Glas2, 0, Breite - y, x \ _TN, y)
+                    e.Graphics.FillRectangle(Balken2, 0, Hoehe - y, x, y)
+                    e.Graphics.FillRectangle(Glas2, 0, Hoehe - y, x \ _TN, y)
 
                 End If
             End If
         ElseIf Style() = ProgressBarStyle.Marquee Then
 
             If _HT = True Then
-                e.Graphics.FillRectangle(Hintergrund, 0, 0, Hoehe, Breite)
+                e.Graphics.FillRectangle(Hintergrund, 0, 0, Breite, Hoehe)
                 Dim Bpt1 As New Point(xOffset, 0)
                 Dim Bpt2 As New Point(_MB + xOffset, y)
                 Dim Brum As New LinearGradientBrush(Bpt1, Bpt2, _BFO, _BFU)
@@ -157,12 +157,12 @@ Public Class PBProgressBar
                 e.Graphics.FillRectangle(Brum, New Rectangle(xOffset, 0, _MB, y))
                 e.Graphics.FillRectangle(Grum, New Rectangle(xOffset, 0, _MB, y / _TN))
             Else
-                y = (Breite / relativwert) * (Value - Minimum)
+                y = (Hoehe / relativwert) * (Value - Minimum)
                 x = (Me.ClientRectangle.Width)
                 Dim Hpkt As Point = New Point(0, 0)
-                Dim Hpkt2 As Point = New Point(Hoehe, 0)
+                Dim Hpkt2 As Point = New Point(Breite, 0)
                 Dim Hintergrund2 As New LinearGradientBrush(Hpkt, Hpkt2, HFarbeOben, HFarbeUnten)
-                e.Graphics.FillRectangle(Hintergrund2, 0, 0, Hoehe, Breite)
+                e.Graphics.FillRectangle(Hintergrund2, 0, 0, Breite, Hoehe)
                 Dim Bpt1 As New Point(0, xOffset)
                 Dim Bpt2 As New Point(x, _MB + xOffset)
                 Dim Brum As New LinearGradientBrush(Bpt1, Bpt2, _BFO, _BFU)
@@ -176,7 +176,7 @@ Public Class PBProgressBar
             ' Continuous style draws the normal bar first, then overlays the moving glass
             ' highlight from Timer2_Tick.
             If _HT = True Then
-                e.Graphics.FillRectangle(Hintergrund, 0, 0, Hoehe, Breite)
+                e.Graphics.FillRectangle(Hintergrund, 0, 0, Breite, Hoehe)
 
                 e.Graphics.FillRectangle(Balken, 0, 0, x, y)
                 Dim Bpt1 As New Point(xOffset, 0)
@@ -184,15 +184,15 @@ Public Class PBProgressBar
                 Dim Grum As New LinearGradientBrush(Bpt1, Bpt2, GlaeserOben, GlaeserUnten)
                 e.Graphics.FillRectangle(Grum, New Rectangle(xOffset, 0, _MB, y / _TN))
             Else
-                y = (Breite / relativwert) * (Value - Minimum)
+                y = (Hoehe / relativwert) * (Value - Minimum)
                 x = (Me.ClientRectangle.Width)
                 Dim Hpkt As Point = New Point(0, 0)
-                Dim Hpkt2 As Point = New Point(Hoehe, 0)
+                Dim Hpkt2 As Point = New Point(Breite, 0)
                 Dim Hintergrund2 As New LinearGradientBrush(Hpkt, Hpkt2, HFarbeOben, HFarbeUnten)
                 Dim Bpkt As Point = New Point(0, 0)
                 Dim Bpkt2 As Point = New Point(x, 0)
                 Dim Balken2 As New LinearGradientBrush(Bpkt, Bpkt2, FarbeOben, FarbeUnten)
-                e.Graphics.FillRectangle(Hintergrund2, 0, 0, Hoehe, Breite)
+                e.Graphics.FillRectangle(Hintergrund2, 0, 0, Breite, Hoehe)
                 e.Graphics.FillRectangle(Balken2, 0, 0, x, y)
 
                 Dim Bpt1 As New Point(0, xOffset)
@@ -209,7 +209,7 @@ Public Class PBProgressBar
 
             ' Centres the text using its measured size. The measurement font uses only the name
             ' and size of _Font.
-            Dim StringLocation As New Point((Hoehe / 2) - (MeasureString(PRZ.ToString + " %", _Font.Name, _Font.Size).Width / 2), CInt((Breite / 2) - (MeasureString(PRZ.ToString + " %", _Font.Name, _Font.Size).Height / 2)))
+            Dim StringLocation As New Point((Breite / 2) - (MeasureString(PRZ.ToString + " %", _Font.Name, _Font.Size).Width / 2), CInt((Hoehe / 2) - (MeasureString(PRZ.ToString + " %", _Font.Name, _Font.Size).Height / 2)))
             If _KF = True Then
                 ' The text is centred, so below about half fill it lies mostly on the background
                 ' and takes the background complement. Beyond that it takes the bar complement.
@@ -224,7 +224,7 @@ Public Class PBProgressBar
         End If
 
         If _CT = True Then
-            Dim StringLocation As New Point((Hoehe / 2) - (MeasureString(_Txt, _Font.Name, _Font.Size).Width / 2), CInt((Breite / 2) - (MeasureString(_Txt, _Font.Name, _Font.Size).Height / 2)))
+            Dim StringLocation As New Point((Breite / 2) - (MeasureString(_Txt, _Font.Name, _Font.Size).Width / 2), CInt((Hoehe / 2) - (MeasureString(_Txt, _Font.Name, _Font.Size).Height / 2)))
             If _FV = True Then
                 Dim gp As New GraphicsPath
                 gp.AddString(_Txt, _Font.FontFamily, _Font.Style, _Font.Size, StringLocation, StringFormat.GenericDefault)
