@@ -35,10 +35,8 @@ Public Class PBProgressBar
     ''' </summary>
     Private Sub Timer2_Tick()
         If _HT Then
-            Dim theheight As Integer = ClientRectangle.Height
             Dim thewidth As Integer = ClientRectangle.Width
             Dim marqueerange As Integer = (Me.Maximum - Me.Minimum)
-            Dim y As Integer = ClientRectangle.Height
             Dim x As Integer = (thewidth / marqueerange) * (Value - Minimum)
             If xOffset >= x + _MB Then
                 ' Once the highlight has passed the fill end, its width is restored from
@@ -54,10 +52,8 @@ Public Class PBProgressBar
             End If
         Else
             Dim theheight As Integer = ClientRectangle.Height
-            Dim thewidth As Integer = ClientRectangle.Width
             Dim marqueerange As Integer = (Me.Maximum - Me.Minimum)
             Dim x As Integer = (theheight / marqueerange) * (Value - Minimum)
-            Dim y As Integer = ClientRectangle.Width
             If xOffset >= x + _MB Then
                 _MB = MarqueeBreite : xOffset = -_MB
             ElseIf xOffset >= x - _MB Then
