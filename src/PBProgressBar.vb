@@ -200,8 +200,8 @@ Public Class PBProgressBar
 
 
         If _PrA = True Then
-            Dim b1 As New SolidBrush(kf(_HFU))
-            Dim b2 As New SolidBrush(kf(_BFU))
+            Dim b1 As New SolidBrush(KomplementaerFarbe(_HFU))
+            Dim b2 As New SolidBrush(KomplementaerFarbe(_BFU))
 
             ' Centres the text using its measured size. The measurement font uses only the name
             ' and size of _Font.
@@ -215,7 +215,7 @@ Public Class PBProgressBar
                     e.Graphics.DrawString(PRZ.ToString + " %", _Font, b2, StringLocation)
                 End If
             Else
-                e.Graphics.DrawString(PRZ.ToString + " %", _Font, New SolidBrush(Color.FromArgb(_FontClr.ToArgb)), StringLocation)
+                e.Graphics.DrawString(PRZ.ToString + " %", _Font, New SolidBrush(_FontClr), StringLocation)
             End If
         End If
 
@@ -592,19 +592,19 @@ Public Class PBProgressBar
 
 #Region "Funktionen"
 
-    Private Function kf(clr As Color) As Color
-        Dim f, y, x As Integer
-        x = clr.R
-        y = clr.G
-        f = clr.B
-        Dim xkf, ykf, fkf As Integer
+    Private Function KomplementaerFarbe(clr As Color) As Color
+        Dim b, g, r As Integer
+        r = clr.R
+        g = clr.G
+        b = clr.B
+        Dim rkf, gkf, bkf As Integer
         ' The absolute value of c - 255 is 255 - c. Example: Navy (0, 0, 128) becomes (255, 255,
         ' 127). The result is always fully opaque.
-        xkf = x - 255 : ykf = y - 255 : fkf = f - 255
-        If xkf < 0 Then xkf = xkf * -1
-        If ykf < 0 Then ykf = ykf * -1
-        If fkf < 0 Then fkf = fkf * -1
-        Return Color.FromArgb(xkf, ykf, fkf)
+        rkf = r - 255 : gkf = g - 255 : bkf = b - 255
+        If rkf < 0 Then rkf = rkf * -1
+        If gkf < 0 Then gkf = gkf * -1
+        If bkf < 0 Then bkf = bkf * -1
+        Return Color.FromArgb(rkf, gkf, bkf)
     End Function
 
     Private Function MeasureString(ByVal Text As String, ByVal FontName As String, ByVal FontSize As Single) As SizeF
