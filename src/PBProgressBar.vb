@@ -205,7 +205,7 @@ Public Class PBProgressBar
 
             ' Centres the text using its measured size. The measurement font uses only the name
             ' and size of _Font.
-            Dim StringLocation As New Point((Breite / 2) - (MeasureString(PRZ.ToString + " %", _Font.Name, _Font.Size).Width / 2), CInt((Hoehe / 2) - (MeasureString(PRZ.ToString + " %", _Font.Name, _Font.Size).Height / 2)))
+            Dim StringLocation As New Point((Breite / 2) - (MeasureString(PRZ.ToString + " %", _Font.Name, _Font.Size).Width / 2), (Hoehe / 2) - (MeasureString(PRZ.ToString + " %", _Font.Name, _Font.Size).Height / 2))
             If _KF = True Then
                 ' The text is centred, so below about half fill it lies mostly on the background
                 ' and takes the background complement. Beyond that it takes the bar complement.
@@ -220,7 +220,7 @@ Public Class PBProgressBar
         End If
 
         If _CT = True Then
-            Dim StringLocation As New Point((Breite / 2) - (MeasureString(_Txt, _Font.Name, _Font.Size).Width / 2), CInt((Hoehe / 2) - (MeasureString(_Txt, _Font.Name, _Font.Size).Height / 2)))
+            Dim StringLocation As New Point((Breite / 2) - (MeasureString(_Txt, _Font.Name, _Font.Size).Width / 2), (Hoehe / 2) - (MeasureString(_Txt, _Font.Name, _Font.Size).Height / 2))
             If _FV = True Then
                 Dim gp As New GraphicsPath
                 gp.AddString(_Txt, _Font.FontFamily, _Font.Style, _Font.Size, StringLocation, StringFormat.GenericDefault)
